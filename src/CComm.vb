@@ -945,7 +945,7 @@ Public Class CComm
                 Return False
             End If
             pos += 2
-            dat_row(CMeasData.enmField.bytStrTyp) = Val(temp)
+            dat_row(CMeasData.enmField.intResult) = Val(temp)
             temp = "&h" & rcv_dat.Substring(pos, 2)
             If Not IsNumeric(temp) Then
                 Return False
@@ -959,7 +959,7 @@ Public Class CComm
             pos += 2
             ' The data number is two bytes, high first: "01" "2C" gives 1 × 256 + 44 = 300.
             ival = CInt(ival * 256 + Val(temp))
-            dat_row(CMeasData.enmField.intDatNo) = ival
+            dat_row(CMeasData.enmField.intCowNo) = ival
             ' 日付
             temp = "&h" & rcv_dat.Substring(pos, 2)
             If Not IsNumeric(temp) Then
@@ -983,7 +983,7 @@ Public Class CComm
             pos += 2
             ival = CInt(Val(temp))
             strVal = strVal & "/" & ival.ToString("00")
-            dat_row(CMeasData.enmField.strDat) = strVal
+            dat_row(CMeasData.enmField.strDate) = strVal
             ' 時間
             temp = "&h" & rcv_dat.Substring(pos, 2)
             If Not IsNumeric(temp) Then
@@ -999,7 +999,7 @@ Public Class CComm
             pos += 2
             ival = CInt(Val(temp))
             strVal = strVal & ":" & ival.ToString("00")
-            dat_row(CMeasData.enmField.strTim) = strVal
+            dat_row(CMeasData.enmField.strTime) = strVal
 
             ' 各計測値
             For i As Integer = 0 To mFLD_IDX_MES_VAL.GetUpperBound(0)
@@ -1012,15 +1012,15 @@ Public Class CComm
                 ' gives 12.3.
                 dat_row(mFLD_IDX_MES_VAL(i)) = Val(temp) / 10
             Next
-            dat_row(CMeasData.enmField.intItmNo) = dat_no
+            dat_row(CMeasData.enmField.intNo) = dat_no
 
             ' The verdict depends only on the status byte. 0 is OK, and any other value is NG.
-            If dat_row(CMeasData.enmField.bytStrTyp) = 0 Then
+            If dat_row(CMeasData.enmField.intResult) = 0 Then
                 temp = "OK"
             Else
                 temp = "NG"
             End If
-            dat_row(CMeasData.enmField.strJdgRslt) = temp
+            dat_row(CMeasData.enmField.strResult) = temp
 
             Return (True)
         End Function

@@ -207,6 +207,8 @@ Public Class frmMain
 
             Dim nRc As CComm.enmComResult = .CmdGetData(sErr)           '測定データ取得コマンド発行
 
+            Call dsp_mes_data()                                         '測定データ展開
+
             Call Sleep(1000)                                            'sleep
 
             Call .ComClose()                                            'ポートクローズ

@@ -560,7 +560,7 @@ Module mdlTool
         CsvJoinStr = s
 
     End Function
-    Public Function CsvJoinNum(ByVal csv_str As String, ByVal itm) As String
+    Public Function CsvJoinNum(ByVal csv_str As String, ByVal itm As Object) As String
         'CSVに数値項目を追加する。
 
         '戻り値:追加後のCSV文字列
