@@ -199,13 +199,15 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
         }
     } else {
         snprintf(line, sizeof line, "%s=%s", key, value);
-        if (sec < 0)
-            from = to = ini.count;
-        else if ((i = find_key(&ini, sec, key)) >= 0)
-            from = i, to = i + 1;
-        else
-            for (from = to = section_end(&ini, sec); from > sec + 1 && ini.line[from - 1][0] == '\0';)
-                from = --to;
+        if (sec >= 0 && (i = find_key(&ini, sec, key)) >= 0) {
+            from = i;
+            to = i + 1;
+        } else if (sec >= 0) {
+            /* a new key goes after the section's last line that is not blank */
+            for (from = section_end(&ini, sec); from > sec + 1 && ini.line[from - 1][0] == '\0';)
+                from--;
+            to = from;
+        }
     }
 
     path = unix_path(file);
