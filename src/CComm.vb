@@ -383,10 +383,12 @@ Public Class CComm
                               , ByVal rsp_msg As CComMsg _
                               , Optional ByVal retry_cnt As Integer = 3) As enmComResult
         ' Sends the command and parses the reply into rsp_msg. ComOk is also returned on cancel,
-        ' on a closed port and on an empty reply, so callers must check rsp_msg.mRspRslt as well.
+        ' on a closed port and on an empty reply, so callers must check rsp_msg.mRspRslt as well:
+        ' it is cleared first, so it is then RspInit and not the result of an earlier reply.
         Dim rsp As String = ""
         Dim rsltComRcv As enmComResult
 
+        rsp_msg.Clear()
         ' There are retry_cnt + 1 attempts: 3 gives four sends, and 0 gives one.
         For cnt As Integer = 0 To retry_cnt
             ' 停止

@@ -247,6 +247,9 @@ ClearParamFile_err:
             End If
             ln_no = ln_no + 1
         Loop Until ret_no < (buf_len - 2)
+        ' Only the ret_no characters that the call returned are kept, without the terminating null
+        ' and the unused buffer, so the quote check below sees the value's last character.
+        rd_buf = Left(rd_buf, ret_no)
 
         '--- タブ以降の文字を取り除く
         i = InStr(rd_buf, vbTab)

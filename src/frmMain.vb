@@ -318,8 +318,8 @@ Public Class frmMain
         With sfdBrows
             .Title = "Please designate the file which saves measured data." '保存ダイアログのタイトル設定
             .Filter = "Measurement data file (*.csv)|*.csv|All files (*.*)|*.*" 'フィルタ
-            ' hh is the 12-hour clock, so 14:05:09 gives 020509 for the time part.
-            .FileName = Now().ToString("yyMMddhhmmss")                          'ファイル名初期値設定
+            ' HH is the 24-hour clock, so 14:05:09 gives 140509 for the time part.
+            .FileName = Now().ToString("yyMMddHHmmss")                          'ファイル名初期値設定
             If .ShowDialog() <> Windows.Forms.DialogResult.OK Then Exit Sub
             blRc = gMeasData.WriteFile(.FileName)
             ' Only success is reported here.

@@ -10,8 +10,8 @@ Module mdlCommon
     '------------------------------------------------------------------------------
     Public Sub Startup()
         ' Must run before LoadPrmInfo, which uses gModeLogCom as the default for the COM LOGGING
-        ' key.
-        Call GetCmdOption()             '// コマンドオプション取得
+        ' key. After the usage message the program ends.
+        If GetCmdOption() Then End      '// コマンドオプション取得
 
         ' Creates gAcsSysInf and the default gPrmDir, which LoadSysInfo needs.
         Call VarInit()                  '// 変数初期値設定

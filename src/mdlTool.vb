@@ -608,7 +608,7 @@ Module mdlTool
         If uTmr <= uNowTmr Then
             Return uNowTmr - uTmr
         Else
-            Return UInt32.MaxValue - (uTmr - uNowTmr)
+            Return UInt32.MaxValue - (uTmr - uNowTmr) + 1UI
         End If
 
     End Function

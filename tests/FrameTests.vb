@@ -4,7 +4,7 @@
 Public Class FrameTests
 
     ' A frame as the unit sends it: STX, data, ETX and the checksum, as CComMsg builds it.
-    Private Function UnitFrame(ByVal data As String) As String
+    Friend Shared Function UnitFrame(ByVal data As String) As String
         Dim msg As New CComm.CComMsg
         msg.mCmdCode = ""
         msg.mData = data

@@ -23,6 +23,15 @@ Public Class ParamTests
     End Sub
 
     <Fact>
+    Public Sub LoadPrmInfo_TakesAQuotedValueWithoutItsQuotes()
+        IO.File.WriteAllText(gAcsPrmInf.ParamFileName, "[SETTING]" & vbCrLf & "COM PORT=""COM7""" & vbCrLf)
+
+        Call LoadPrmInfo()
+
+        Assert.Equal("COM7", gSetting.ComPort)
+    End Sub
+
+    <Fact>
     Public Sub LoadPrmInfo_MissingFileGivesDefaults()
         gSetting.ComPort = "COM7"
         gSetting.ComBaurate = 9600

@@ -7,6 +7,14 @@ Public Class UnitTests
 
     Private ReadOnly mUnit As Process
 
+    Private Declare Function posix_openpt Lib "libc" (ByVal flags As Integer) As Integer
+    Private Declare Function grantpt Lib "libc" (ByVal fd As Integer) As Integer
+    Private Declare Function unlockpt Lib "libc" (ByVal fd As Integer) As Integer
+    Private Declare Function ptsname Lib "libc" (ByVal fd As Integer) As IntPtr
+    Private Declare Function PtyRead Lib "libc" Alias "read" (ByVal fd As Integer, ByVal buf() As Byte, ByVal count As IntPtr) As IntPtr
+    Private Declare Function PtyWrite Lib "libc" Alias "write" (ByVal fd As Integer, ByVal buf() As Byte, ByVal count As IntPtr) As IntPtr
+    Private Declare Function PtyClose Lib "libc" Alias "close" (ByVal fd As Integer) As Integer
+
     Public Sub New()
         ' Six readings, two frames: status 00 for the odd numbers, 01 for the even ones.
         Dim readings As New List(Of String)
@@ -59,6 +67,34 @@ Public Class UnitTests
         Assert.Equal(New String() {"OK", "NG", "OK", "NG", "OK", "NG"}, _
                      gMeasData.MeasData.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(CMeasData.enmField.strResult))).ToArray())
         Assert.Equal(6, gMeasData.MeasData.Rows(5)(CMeasData.enmField.intCowNo))
+    End Sub
+
+    <Fact>
+    Public Sub CmdGetData_EndsAtAnEmptyLineWithoutStoringTheBlockAgain()
+        ' The test plays the unit on a pseudo-terminal of its own: one block, then an empty line.
+        Dim master As Integer = posix_openpt(&H102)     ' O_RDWR Or O_NOCTTY
+        Assert.Equal(0, grantpt(master) + unlockpt(master))
+        gComm.ComClose()
+        gSetting.ComPort = Runtime.InteropServices.Marshal.PtrToStringAnsi(ptsname(master))
+        Assert.True(gComm.ComOpen(gSetting, True))
+        Dim unit As Task = Task.Run(Sub()
+                                        Dim c(0) As Byte
+                                        For Each reply As String In {FrameTests.UnitFrame("00012C180C1F173B7B000102030405FF"), ""}
+                                            Do
+                                            Loop Until PtyRead(master, c, New IntPtr(1)).ToInt32() <> 1 OrElse c(0) = 10
+                                            Dim bytes() As Byte = Text.Encoding.ASCII.GetBytes(reply & vbCrLf)
+                                            PtyWrite(master, bytes, New IntPtr(bytes.Length))
+                                        Next
+                                    End Sub)
+        Dim err_msg As String = Nothing
+
+        Assert.Equal(CComm.enmComResult.ComOk, gComm.CmdGetData(err_msg))
+
+        Assert.Equal("", err_msg)
+        Assert.Equal(1, gMeasData.DataCount)
+        unit.Wait()
+        gComm.ComClose()
+        PtyClose(master)
     End Sub
 
     <Fact>
