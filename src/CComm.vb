@@ -19,8 +19,8 @@ Public Class CComm
     Public Const NAK_ERR_CMD As String = "1"
     Public Const NAK_ERR_CHK_SUM As String = "2"
     Public Shared NAK_ERR_MSG(,) As Object = { _
-        {NAK_ERR_CMD, "Command error"}, _
-        {NAK_ERR_CHK_SUM, "Check-sum error"}}
+        {NAK_ERR_CMD, MSG_ERR_NAK_CMD}, _
+        {NAK_ERR_CHK_SUM, MSG_ERR_NAK_SUM}}
     Private Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Int32)
     ' 通信ポート
     ' ------------------------------------------------------------
@@ -204,7 +204,7 @@ Public Class CComm
                 If ex.InnerException IsNot Nothing Then
                     inner = ex.InnerException.Message
                 End If
-                MessageBox.Show("Communication port error" & vbCrLf & ex.Message _
+                MessageBox.Show(MSG_ERR_COM_POT & vbCrLf & ex.Message _
                    & vbCrLf & inner _
                    , My.Application.Info.ProductName _
                    , MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -252,7 +252,7 @@ Public Class CComm
             If ex.InnerException IsNot Nothing Then
                 inner = ex.InnerException.Message
             End If
-            MessageBox.Show("Communication port error" & vbCrLf & ex.Message _
+            MessageBox.Show(MSG_ERR_COM_POT & vbCrLf & ex.Message _
                    & vbCrLf & inner _
                    , My.Application.Info.ProductName _
                    , MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -287,7 +287,7 @@ Public Class CComm
             If ex.InnerException IsNot Nothing Then
                 inner = ex.InnerException.Message
             End If
-            MessageBox.Show("Communication port error" & vbCrLf & ex.Message _
+            MessageBox.Show(MSG_ERR_COM_POT & vbCrLf & ex.Message _
                    & vbCrLf & inner _
                    , My.Application.Info.ProductName _
                    , MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -331,7 +331,7 @@ Public Class CComm
                 If ex.InnerException IsNot Nothing Then
                     inner = ex.InnerException.Message
                 End If
-                MessageBox.Show("Communication port error" & vbCrLf & ex.Message _
+                MessageBox.Show(MSG_ERR_COM_POT & vbCrLf & ex.Message _
                    & vbCrLf & inner _
                    , My.Application.Info.ProductName _
                    , MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -357,7 +357,7 @@ Public Class CComm
                 If ex.InnerException IsNot Nothing Then
                     inner = ex.InnerException.Message
                 End If
-                MessageBox.Show("Communication port reception error" & vbCrLf & ex.Message _
+                MessageBox.Show(MSG_ERR_COM_RCV & vbCrLf & ex.Message _
                                & vbCrLf & inner _
                                 , My.Application.Info.ProductName _
                                 , MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -371,7 +371,7 @@ Public Class CComm
         ' error after a reset is always shown.
         If e.EventType <> mErrRcvTyp Then
             mErrRcvTyp = e.EventType
-            MessageBox.Show("Communication port reception error" & vbCrLf & e.EventType.ToString _
+            MessageBox.Show(MSG_ERR_COM_RCV & vbCrLf & e.EventType.ToString _
                            , My.Application.Info.ProductName _
                            , MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
@@ -694,7 +694,7 @@ Public Class CComm
                     ' ---
                     '  1 バイト固定
                     ' ------------
-                    If Len(msg) <> 1 Then
+                    If Len(msg) <> RSP_LGH_ACK Then
                         mRspRslt = CComm.CComMsg.enmRspRslt.RspErrLgh
                         Return
                     End If
@@ -707,7 +707,7 @@ Public Class CComm
                     ' ---
                     '  3 バイト固定
                     ' ------------
-                    If Len(msg) <> 3 Then
+                    If Len(msg) <> RSP_LGH_NAK Then
                         mRspRslt = CComm.CComMsg.enmRspRslt.RspErrLgh
                         Return
                     End If
@@ -763,20 +763,20 @@ Public Class CComm
                 Case enmRspRslt.RspOk
                     msg = ""
                 Case enmRspRslt.RspErrChkSum
-                    msg = "Check-sum error"
+                    msg = MSG_ERR_COM_SUM
                 Case enmRspRslt.RspErrLgh
-                    msg = "Message length error"
+                    msg = MSG_ERR_COM_LGH
                 Case enmRspRslt.RspErrFmt
-                    msg = "Format error"
+                    msg = MSG_ERR_COM_FMT
                 Case enmRspRslt.RspErrNak
-                    msg = "Error reply : " & mErrCode & "."
+                    msg = MSG_ERR_COM_NAK & mErrCode & "."
                     msg &= GetCodLstDat(NAK_ERR_MSG, mErrCode)
                 Case enmRspRslt.RspErrTmout
-                    msg = "No response"
+                    msg = MSG_ERR_COM_TMO
                 Case enmRspRslt.RspErrCom
-                    msg = "Communication port reception error [" & mErrComMsg & "]"
+                    msg = MSG_ERR_COM_RCV & " [" & mErrComMsg & "]"
                 Case Else
-                    msg = "Other errors"
+                    msg = MSG_ERR_COM_OTH
             End Select
             Return msg
         End Function
@@ -1018,9 +1018,9 @@ Public Class CComm
 
             ' The verdict depends only on the status byte. 0 is OK, and any other value is NG.
             If dat_row(CMeasData.enmField.intResult) = 0 Then
-                temp = "OK"
+                temp = MSG_RESULT_OK
             Else
-                temp = "NG"
+                temp = MSG_RESULT_NG
             End If
             dat_row(CMeasData.enmField.strResult) = temp
 

@@ -155,7 +155,7 @@ Public Class CMeasData
             If (Not ex.InnerException Is Nothing) Then
                 inr_msg = ex.InnerException.Message
             End If
-            ErrMsg("An error occurred by writing in of a file." & vbCrLf & file_nm & vbCrLf & vbCrLf & ex.Message & vbCrLf & inr_msg, MsgBoxStyle.Critical, "")
+            ErrMsg(MSG_ERR_FILE_WT & vbCrLf & file_nm & vbCrLf & vbCrLf & ex.Message & vbCrLf & inr_msg, MsgBoxStyle.Critical, "")
             ret_val = False
         End Try
 

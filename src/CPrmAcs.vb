@@ -207,7 +207,7 @@ ClearParamFile_err:
         Do
             If ln_no > 10 Then
 
-                err_dsp_wkr("Program error" & vbCrLf _
+                err_dsp_wkr(MSG_ERR_PRG & vbCrLf _
                             & "ReadIniPrm() GetPrivateProfileString Buffer Overflow " & vbCrLf _
                             & "File:" & ini_fnm & vbCrLf _
                             & "SECTION:" & sct_nm & " KEY:" & key_nm, _
@@ -236,7 +236,7 @@ ClearParamFile_err:
                         ' Each Replace fills only the first remaining "$", so the four calls must
                         ' follow the placeholder order. A "$" inside an inserted value would
                         ' receive the next value.
-                        msg = "Parameter file Read error" & vbCrLf & "$" & vbCrLf & "File: $" & vbCrLf & "SECTION: $" & vbCrLf & "KEY: $"
+                        msg = MSG_ERR_PRM_RD
                         msg = Replace(msg, "$", Err.Description, 1, 1)
                         msg = Replace(msg, "$", ini_fnm, 1, 1)
                         msg = Replace(msg, "$", sct_nm, 1, 1)
@@ -290,11 +290,7 @@ ClearParamFile_err:
         ' A zero return with LastDllError 0 still returns 1, but shows no message.
         If ret_no = 0 Then
             If Err.LastDllError <> 0 Then
-                msg = "Parameter file Write error" & vbCrLf & _
-                        "File: $" & vbCrLf & _
-                        "SECTION: $" & vbCrLf & _
-                        "KEY: $" & vbCrLf & _
-                        "DATA: $"
+                msg = MSG_ERR_PRM_WT
                 msg = Replace(msg, "$", ini_fnm, 1, 1)
                 msg = Replace(msg, "$", sct_nm, 1, 1)
                 msg = Replace(msg, "$", key_nm, 1, 1)

@@ -37,7 +37,7 @@ Public Class frmMain
         Text &= GetVersionStr()
         Call Startup()
         Call dsp_init()
-        Call LoadSysParamWnd(gAcsPrmInf, Me, "MAIN WINDOW", Me.Left, Me.Top, Me.Width, Me.Height, Me.WindowState)
+        Call LoadSysParamWnd(gAcsPrmInf, Me, PSCT_SYS_MAIN_WND, Me.Left, Me.Top, Me.Width, Me.Height, Me.WindowState)
 
     End Sub
 
@@ -46,7 +46,7 @@ Public Class frmMain
         '終了処理
         Call gComm.ComCancel()                          '通信中止
 
-        Call SaveSysParamWnd(gAcsPrmInf, Me, "MAIN WINDOW")
+        Call SaveSysParamWnd(gAcsPrmInf, Me, PSCT_SYS_MAIN_WND)
 
     End Sub
 
@@ -159,14 +159,14 @@ Public Class frmMain
                     rowDsp.Cells(grdCOL_List.gcDAT_NO).Value = nRow + 1
 
                     '結果
-                    Dim nRes As Integer = CInt(row.Item(0))
+                    Dim nRes As Integer = CInt(row.Item(CMeasData.enmField.intResult))
                     Dim sRes As String
-                    ' A value of 0 in the first field is OK and any other number is NG; the NG
-                    ' text is what dgvList_CellFormatting colours.
+                    ' A result of 0 is OK and any other number is NG; the NG text is what
+                    ' dgvList_CellFormatting colours.
                     If nRes = 0 Then
-                        sRes = "OK"
+                        sRes = MSG_RESULT_OK
                     Else
-                        sRes = "NG"
+                        sRes = MSG_RESULT_NG
                     End If
                     rowDsp.Cells(grdCOL_List.gcRESULT).Value = sRes
 
@@ -221,9 +221,9 @@ Public Class frmMain
 
             'コマンド結果判定
             If nRc = CComm.enmComResult.ComOk Then
-                Call DspMsgCmn("Measured data was read.", MsgBoxStyle.Information)
+                Call DspMsgCmn(MSG_GET_DATA, MsgBoxStyle.Information)
             Else
-                Call ErrMsg("An error occurred by communication." & vbCrLf & vbCrLf & sErr, MsgBoxStyle.Critical, "")
+                Call ErrMsg(MSG_ERR_COM_RSP & vbCrLf & vbCrLf & sErr, MsgBoxStyle.Critical, "")
             End If
 
         End With
@@ -235,7 +235,7 @@ Public Class frmMain
         Dim sErr As String = Nothing                                    'エラー文字列
 
         '確認メッセージ
-        If Not DspMsgCmn("Do you set the date and time?", _
+        If Not DspMsgCmn(MSG_DATE_SET_CHK, _
                          MsgBoxStyle.Information Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2) = MsgBoxResult.Yes Then
             Exit Sub
         End If
@@ -260,9 +260,9 @@ Public Class frmMain
 
             'コマンド結果判定
             If nRc = CComm.enmComResult.ComOk Then
-                Call DspMsgCmn("The date and time were set.", MsgBoxStyle.Information)
+                Call DspMsgCmn(MSG_DATE_SET, MsgBoxStyle.Information)
             Else
-                Call ErrMsg("An error occurred by communication." & vbCrLf & vbCrLf & sErr, MsgBoxStyle.Critical, "")
+                Call ErrMsg(MSG_ERR_COM_RSP & vbCrLf & vbCrLf & sErr, MsgBoxStyle.Critical, "")
             End If
 
         End With
@@ -274,7 +274,7 @@ Public Class frmMain
         Dim sErr As String = Nothing                                    'エラー文字列
 
         '確認メッセージ
-        If Not DspMsgCmn("Do you clear measured data?", _
+        If Not DspMsgCmn(MSG_DATA_CLR_CHK, _
                          MsgBoxStyle.Information Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2) = MsgBoxResult.Yes Then
             Exit Sub
         End If
@@ -298,9 +298,9 @@ Public Class frmMain
 
             'コマンド結果判定
             If nRc = CComm.enmComResult.ComOk Then
-                Call DspMsgCmn("Measured data was cleared.", MsgBoxStyle.Information)
+                Call DspMsgCmn(MSG_DATA_CLR, MsgBoxStyle.Information)
             Else
-                Call ErrMsg("An error occurred by communication." & vbCrLf & vbCrLf & sErr, MsgBoxStyle.Critical, "")
+                Call ErrMsg(MSG_ERR_COM_RSP & vbCrLf & vbCrLf & sErr, MsgBoxStyle.Critical, "")
             End If
 
         End With
@@ -316,14 +316,14 @@ Public Class frmMain
         Dim blRc As Boolean
 
         With sfdBrows
-            .Title = "Please designate the file which saves measured data." '保存ダイアログのタイトル設定
-            .Filter = "Measurement data file (*.csv)|*.csv|All files (*.*)|*.*" 'フィルタ
+            .Title = MSG_MES_SAV_HDR                                            '保存ダイアログのタイトル設定
+            .Filter = MSG_MES_FIL_FLT                                           'フィルタ
             ' HH is the 24-hour clock, so 14:05:09 gives 140509 for the time part.
             .FileName = Now().ToString("yyMMddHHmmss")                          'ファイル名初期値設定
             If .ShowDialog() <> Windows.Forms.DialogResult.OK Then Exit Sub
             blRc = gMeasData.WriteFile(.FileName)
             ' Only success is reported here.
-            If blRc Then Call DspMsgCmn("Measured data was saved.", MsgBoxStyle.Information)
+            If blRc Then Call DspMsgCmn(MSG_SAVE_DATA, MsgBoxStyle.Information)
         End With
 
     End Sub
@@ -339,7 +339,7 @@ Public Class frmMain
             ' pink across all columns.
             If e.ColumnIndex = grdCOL_List.gcRESULT Then                '結果
                 Dim clrBack, clrFore As Color
-                If e.Value = "NG" Then
+                If e.Value = MSG_RESULT_NG Then
                     clrBack = Color.FromArgb(255, 220, 255)             'NGなら色分け
                     clrFore = SystemColors.WindowText
                 Else

@@ -167,23 +167,21 @@ ERROR_PRN:
         With gAcsPrmInf
             '------ COMポート
             strVal = ""
-            ' These key literals must match the PKEY_PRM_COM_* constants and the key written by
-            ' SavePrmInfo.
-            .ReadParamValue(PSCT_PRM_SETTING, "COM PORT", INI_COM_PORT, strVal)
+            .ReadParamValue(PSCT_PRM_SETTING, PKEY_PRM_COM_POT, INI_COM_PORT, strVal)
             gSetting.ComPort = strVal
 
             '------ Baurate
-            .ReadParamValue(PSCT_PRM_SETTING, "COM BAURATE", CStr(INI_COM_BAURATE), strVal)
+            .ReadParamValue(PSCT_PRM_SETTING, PKEY_PRM_COM_BAU, CStr(INI_COM_BAURATE), strVal)
             ' Val returns 0 for non-numeric text. For example, "38400" gives 38400.
             gSetting.ComBaurate = Val(strVal)
 
             '------ Parity
-            .ReadParamValue(PSCT_PRM_SETTING, "COM PARITY", CStr(INI_COM_PARITY), strVal)
+            .ReadParamValue(PSCT_PRM_SETTING, PKEY_PRM_COM_PRT, CStr(INI_COM_PARITY), strVal)
             ' The number maps onto IO.Ports.Parity, where 0 is None.
             gSetting.ComParity = Val(strVal)
 
             '------ 通信ログ出力 モード
-            .ReadParamValue(PSCT_PRM_SETTING, "COM LOGGING", gModeLogCom.ToString, strVal)
+            .ReadParamValue(PSCT_PRM_SETTING, PKEY_PRM_COM_LOG, gModeLogCom.ToString, strVal)
             ' The default carries the command-line value, but a file value of "False" turns /LC
             ' off. The comparison ignores case.
             gModeLogCom = (strVal.ToUpper = "TRUE")
@@ -199,7 +197,7 @@ ERROR_PRN:
         With gAcsPrmInf
 
             '------ COM番号
-            .WriteParamValue(PSCT_PRM_SETTING, "COM PORT", gSetting.ComPort)
+            .WriteParamValue(PSCT_PRM_SETTING, PKEY_PRM_COM_POT, gSetting.ComPort)
         End With
     End Sub
 

@@ -48,7 +48,7 @@ Module mdlDefine
     '------ *System
     Public Const PSCT_SYS_COMMON As String = "COMMON"           '// コモン
     ''' <summary>
-    ''' Section of the system INI that holds the LEFT, TOP, WIDTH, HEIGHT and STATE keys.
+    ''' Section that holds the main window's LEFT, TOP, WIDTH, HEIGHT and STATE keys.
     ''' </summary>
     Public Const PSCT_SYS_MAIN_WND As String = "MAIN WINDOW"    '// メインウィンドウ
     '------ *Parameter
@@ -71,10 +71,6 @@ Module mdlDefine
     '------ *Parameter
     '------ +Setting
     Public Const PKEY_PRM_COM_POT As String = "COM PORT"        '// COM Port
-    ''' <summary>
-    ''' LoadPrmInfo and SavePrmInfo use literal key strings instead of these constants, so renaming
-    ''' a key here alone changes nothing in the file.
-    ''' </summary>
     Public Const PKEY_PRM_COM_BAU As String = "COM BAURATE"     '// Baurate
     Public Const PKEY_PRM_COM_PRT As String = "COM PARITY"      '// Parity
     Public Const PKEY_PRM_COM_LOG As String = "COM LOGGING"     '// 通信ログ

@@ -44,7 +44,7 @@ Module mdlTool
 
         Dim msg As String
 
-        msg = "Program error"
+        msg = MSG_ERR_PRG
         If fnc_nm = "" Then
             msg = msg & vbCrLf
         Else
@@ -188,15 +188,15 @@ Module mdlTool
             frm.WindowState = FormWindowState.Normal
         End If
 
-        prm_acs.ReadParamValue(sct_nm, "LEFT", def_lft, tmp_val)
+        prm_acs.ReadParamValue(sct_nm, PKEY_SYS_WND_LEFT, def_lft, tmp_val)
         frm.Left = Val(tmp_val)
-        prm_acs.ReadParamValue(sct_nm, "TOP", def_top, tmp_val)
+        prm_acs.ReadParamValue(sct_nm, PKEY_SYS_WND_TOP, def_top, tmp_val)
         frm.Top = Val(tmp_val)
-        prm_acs.ReadParamValue(sct_nm, "WIDTH", def_wdh, tmp_val)
+        prm_acs.ReadParamValue(sct_nm, PKEY_SYS_WND_WIDTH, def_wdh, tmp_val)
         frm.Width = Val(tmp_val)
-        prm_acs.ReadParamValue(sct_nm, "HEIGHT", def_hgt, tmp_val)
+        prm_acs.ReadParamValue(sct_nm, PKEY_SYS_WND_HEIGHT, def_hgt, tmp_val)
         frm.Height = Val(tmp_val)
-        prm_acs.ReadParamValue(sct_nm, "STATE", def_stt, tmp_val)
+        prm_acs.ReadParamValue(sct_nm, PKEY_SYS_WND_STATE, def_stt, tmp_val)
         frm.WindowState = Val(tmp_val)
 
     End Sub
@@ -215,11 +215,11 @@ Module mdlTool
         ' than the maximized ones. The form is left in Normal state afterwards.
         frm_stt = frm.WindowState
         frm.WindowState = FormWindowState.Normal
-        prm_acs.WriteParamValue(sct_nm, "LEFT", frm.Left)
-        prm_acs.WriteParamValue(sct_nm, "TOP", frm.Top)
-        prm_acs.WriteParamValue(sct_nm, "WIDTH", frm.Width)
-        prm_acs.WriteParamValue(sct_nm, "HEIGHT", frm.Height)
-        prm_acs.WriteParamValue(sct_nm, "STATE", frm_stt)
+        prm_acs.WriteParamValue(sct_nm, PKEY_SYS_WND_LEFT, frm.Left)
+        prm_acs.WriteParamValue(sct_nm, PKEY_SYS_WND_TOP, frm.Top)
+        prm_acs.WriteParamValue(sct_nm, PKEY_SYS_WND_WIDTH, frm.Width)
+        prm_acs.WriteParamValue(sct_nm, PKEY_SYS_WND_HEIGHT, frm.Height)
+        prm_acs.WriteParamValue(sct_nm, PKEY_SYS_WND_STATE, frm_stt)
 
     End Sub
     Public Sub LoadSysParamDlg(ByVal prm_acs As CPrmAcs, ByVal frm As Form, ByVal sct_nm As String, _
@@ -242,11 +242,11 @@ Module mdlTool
             frm.WindowState = FormWindowState.Normal
         End If
 
-        prm_acs.ReadParamValue(sct_nm, "LEFT", def_lft, tmp_val)
+        prm_acs.ReadParamValue(sct_nm, PKEY_SYS_WND_LEFT, def_lft, tmp_val)
         frm.Left = Val(tmp_val)
-        prm_acs.ReadParamValue(sct_nm, "TOP", def_top, tmp_val)
+        prm_acs.ReadParamValue(sct_nm, PKEY_SYS_WND_TOP, def_top, tmp_val)
         frm.Top = Val(tmp_val)
-        prm_acs.ReadParamValue(sct_nm, "STATE", def_stt, tmp_val)
+        prm_acs.ReadParamValue(sct_nm, PKEY_SYS_WND_STATE, def_stt, tmp_val)
         frm.WindowState = Val(tmp_val)
 
     End Sub
@@ -263,9 +263,9 @@ Module mdlTool
         ' Same order as SaveSysParamWnd: keep the state, restore, then write the normal position.
         frm_stt = frm.WindowState
         frm.WindowState = FormWindowState.Normal
-        prm_acs.WriteParamValue(sct_nm, "LEFT", frm.Left)
-        prm_acs.WriteParamValue(sct_nm, "TOP", frm.Top)
-        prm_acs.WriteParamValue(sct_nm, "STATE", frm_stt)
+        prm_acs.WriteParamValue(sct_nm, PKEY_SYS_WND_LEFT, frm.Left)
+        prm_acs.WriteParamValue(sct_nm, PKEY_SYS_WND_TOP, frm.Top)
+        prm_acs.WriteParamValue(sct_nm, PKEY_SYS_WND_STATE, frm_stt)
 
     End Sub
     Public Function MakeFilePath(ByVal pth As String, ByVal fil As String) As String
