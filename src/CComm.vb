@@ -59,7 +59,7 @@ Public Class CComm
     ''' </summary>
     Public Function GetComPortList() As String()
         Dim comPortName As String
-        Dim portName As String = ""
+        Dim portNoStr As String = ""
 
         ' System.IO.Ports.SerialPort.GetPortNames関数の内容のままだと、Comポートを２桁以上搭載した機器の場合
         ' 正しい順番でComポートをつかまえてくれないバグ？があるため、修正しコードをかいていますっ
@@ -73,13 +73,13 @@ Public Class CComm
             ' The number is taken from the 4th and, if it is a digit, the 5th character. A number
             ' of three or more digits keeps only its first two digits. A name with no digits there
             ' becomes 0.
-            portName = Mid(comPortName, 4, 1)
+            portNoStr = Mid(comPortName, 4, 1)
             Dim chr2 As String = Mid(comPortName, 5, 1)
             If IsNumeric(chr2) Then
-                portName &= chr2
+                portNoStr &= chr2
             End If
 
-            port_no(i) = CInt(Val(portName))
+            port_no(i) = CInt(Val(portNoStr))
             If gModeLogCom Then
                 gComLog.LogWrite("COM Port-" & i.ToString & "." & portNames(i) _
                              & ":" & port_no(i).ToString)

@@ -339,7 +339,7 @@ Module mdlTool
         Dim file_ver_inf As System.Diagnostics.FileVersionInfo
         Dim Major As Integer
         Dim Minor As Integer
-        Dim Build As Integer
+        Dim Revision As Integer
 
         Dim asm As System.Reflection.Assembly
         asm = System.Reflection.Assembly.GetExecutingAssembly()
@@ -347,14 +347,14 @@ Module mdlTool
 
         file_ver_inf = System.Diagnostics.FileVersionInfo.GetVersionInfo(file_nam)
 
-        Build = file_ver_inf.FileMajorPart
+        Major = file_ver_inf.FileMajorPart
         Minor = file_ver_inf.FileMinorPart
-        Major = file_ver_inf.FilePrivatePart
+        Revision = file_ver_inf.FilePrivatePart
 
         GetVersionStr = _
-            Build.ToString & "." & _
+            Major.ToString & "." & _
             Minor.ToString("00") & "." & _
-            Major.ToString
+            Revision.ToString
 
     End Function
     Public Function FmtHex(ByVal num As Long, ByVal lgh As Integer) As String
