@@ -715,8 +715,7 @@ Public Class CComm
                     mData = ""
                     ' The two hex digits are the ASCII code of the error code. For example, "31"
                     ' becomes "1", a command error. CCmdNak encodes the code the same way.
-                    Dim idx As String = CStr(Val("&h" & msg.Substring(1, 2)))
-                    mErrCode = Chr(CInt(idx))
+                    mErrCode = Chr(CInt(Val("&h" & msg.Substring(1, 2))))
                     mRspRslt = CComm.CComMsg.enmRspRslt.RspErrNak
                     Return
 
@@ -872,7 +871,7 @@ Public Class CComm
         Inherits CComMsg
 
         ' 各計測項目レングス
-        Public Const MES_ITM_MSG_LGH As Integer = &H20S
+        Public Const MES_ITM_MSG_LGH As Integer = 32
         ' 計測値のフィールドインデックス
         ' ------------------------------
         Private mFLD_IDX_MES_VAL As CMeasData.enmField() = { _

@@ -140,7 +140,7 @@ log_wr_err:
     '   機能:   Add logファイル名取得
     '   入力:   log_no  =   log file No
     '================================================================================
-    Private Function get_log_fil_nm(ByVal log_no As Integer) As Object
+    Private Function get_log_fil_nm(ByVal log_no As Integer) As String
         Dim log_fil_nm As String
 
         log_fil_nm = mLogFileNameBdy & log_no & "." & mLogFileNameExt

@@ -370,7 +370,7 @@ ClearParamFile_err:
     Private Sub err_dsp_wkr(ByVal msg As String, ByVal btn As Integer, _
                             Optional ByVal titl As String = "")
         ' OkOnly is 0, so the style passes through unchanged.
-        ErrMsg(msg, CType(btn + MsgBoxStyle.OkOnly, MsgBoxStyle), titl)
+        ErrMsg(msg, btn + MsgBoxStyle.OkOnly, titl)
     End Sub
 
 

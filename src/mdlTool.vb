@@ -97,9 +97,7 @@ Module mdlTool
     Public Sub ErrMsgInp(ByVal msg As String, ByVal titl As String)
         'ユーザの入力内容によるエラーメッセージ表示
 
-        Dim r As MsgBoxResult
-
-        r = DspMsg(msg, MsgBoxStyle.Exclamation, titl)
+        DspMsg(msg, MsgBoxStyle.Exclamation, titl)
 
     End Sub
     ''' <summary>
