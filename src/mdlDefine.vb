@@ -122,7 +122,6 @@ Module mdlDefine
     Public Const MSG_RESULT_OK As String = "OK"
     Public Const MSG_RESULT_NG As String = "NG"
 #End Region
-    '<T-Version>
 #Region " Module Variables "
     '==============================================================================
     '  Function : モジュール変数定義
@@ -173,5 +172,4 @@ Module mdlDefine
     '------ 測定データ格納クラス
     Public gMeasData As CMeasData
 #End Region
-    '</T-Version>
 End Module
